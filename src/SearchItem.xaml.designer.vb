@@ -41,4 +41,20 @@ Partial Public Class SearchItem
     '''</remarks>
     Friend WithEvents Version As Global.System.Windows.Controls.TextBlock
 
+    Private _contentLoaded As Boolean
+
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    Public Sub InitializeComponent()
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = True
+        Global.System.Windows.Application.LoadComponent(Me, New Global.System.Uri("/MusicBox_Baidu;component/SearchItem.xaml", Global.System.UriKind.Relative))
+        Me.LayoutRoot = CType(Me.FindName("LayoutRoot"), Global.System.Windows.Controls.Grid)
+        Me.ItemName = CType(Me.FindName("ItemName"), Global.System.Windows.Controls.TextBlock)
+        Me.ItemAuthor = CType(Me.FindName("ItemAuthor"), Global.System.Windows.Controls.TextBlock)
+        Me.Version = CType(Me.FindName("Version"), Global.System.Windows.Controls.TextBlock)
+    End Sub
 End Class
