@@ -243,6 +243,7 @@ Partial Public Class MainPage
             Button1.IsEnabled = False
 
             SearchKey = HttpUtility.UrlEncode(SearchKey)
+            SearchKey = HttpUtility.UrlEncode(SearchKey)
 
             NowPage += 1
             ' Pages hold 30 rows, and pn is the row offset. The first More tap sends pn=30, the
