@@ -19,8 +19,7 @@ Public Module PhoneHost
             line = Console.ReadLine()
         End While
         ' The work already queued runs before the program ends.
-        UIThread.Invoke(Sub()
-                        End Sub)
+        UIThread.Settle()
     End Sub
 
     ' type NAME [TEXT], tap NAME [INDEX] or show.

@@ -63,6 +63,12 @@ Namespace System.Windows.Threading
                      End Sub)
             done.Task.GetAwaiter().GetResult()
         End Sub
+
+        ''' <summary>Lets the work already queued run.</summary>
+        Public Shared Sub Settle()
+            Invoke(Sub()
+                   End Sub)
+        End Sub
     End Class
 
 End Namespace

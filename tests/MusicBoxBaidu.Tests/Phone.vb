@@ -41,13 +41,7 @@ Public Module Phone
     ''' <summary>Taps on the UI thread, then lets what the tap queued run.</summary>
     Public Sub Tap(element As UIElement)
         UIThread.Invoke(AddressOf element.PerformTap)
-        Settle()
-    End Sub
-
-    ''' <summary>Lets the work already queued on the UI thread run.</summary>
-    Public Sub Settle()
-        UIThread.Invoke(Sub()
-                        End Sub)
+        UIThread.Settle()
     End Sub
 
     Public Sub WaitFor(condition As Func(Of Boolean))
@@ -78,7 +72,7 @@ Public Module Phone
         list.SelectedIndex = row
         Tap(list)
         WaitFor(Function() BackgroundAudioPlayer.Instance.Track IsNot before AndAlso BackgroundAudioPlayer.Instance.PlayerState = PlayState.Playing)
-        Settle()
+        UIThread.Settle()
         Return list.Items(row)
     End Function
 End Module

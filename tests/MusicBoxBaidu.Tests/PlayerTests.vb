@@ -31,7 +31,7 @@ Public Class PlayerTests
                                 offAtOnce = Not skip.IsEnabled AndAlso indicator.IsIndeterminate
                             End Sub)
             Assert.True(offAtOnce)
-            Settle()
+            UIThread.Settle()
             Assert.True(skip.IsEnabled)
             Assert.False(indicator.IsIndeterminate)
         Next
