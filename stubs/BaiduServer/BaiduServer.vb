@@ -68,12 +68,13 @@ Public Module BaiduServer
         If Not Integer.TryParse(rn, take) Then take = 30
         Dim found = Enumerable.Range(0, Songs.Length).Where(Function(id) Songs(id).Take(3).Any(Function(text) text.Contains(words, StringComparison.OrdinalIgnoreCase))).Skip(skip).Take(take)
         Dim page As New StringBuilder("<html><body><table>")
+        Dim row = skip
         For Each id In found
             Dim song = Songs(id)
             Dim name = HttpUtility.HtmlEncode(song(0))
             If words <> "" Then name = Regex.Replace(name, Regex.Escape(HttpUtility.HtmlEncode(words)), "<em>$0</em>", RegexOptions.IgnoreCase)
-            skip += 1
-            page.Append($"<tr><td class=""first"">{skip}</td><td class=""second""><a href=""#"">{name}</a></td><td class=""third""><a href=""#"">{HttpUtility.HtmlEncode(song(1))}</a></td>")
+            row += 1
+            page.Append($"<tr><td class=""first"">{row}</td><td class=""second""><a href=""#"">{name}</a></td><td class=""third""><a href=""#"">{HttpUtility.HtmlEncode(song(1))}</a></td>")
             page.Append($"<td class=""fourth""><a href=""#"">{HttpUtility.HtmlEncode(song(2))}</a></td><td class=""fifth""><a class=""btn_replace st"" href=""http://mp3.baidu.com/song/{id}"" target=""_blank"">试听</a></td></tr>")
         Next
         Return page.Append("</table></body></html>").ToString()
