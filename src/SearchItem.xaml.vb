@@ -27,6 +27,9 @@ Public Class SearchItem
         MusicName = Name
         MusicAuthor = Author
         MusicVersion = Version
+        ItemUrl_ = Url
+        ItemKey_ = Key
+        ItemIcon_ = Icon
     End Sub
 
     Public Property MusicName As String
