@@ -259,12 +259,16 @@ Partial Public Class MainPage
 
     Private Sub MainPage_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' 实例化一个定时器，用来限制更新的频率
+        ' A page that loads again stops its old timer first.
+        If _timer IsNot Nothing Then _timer.Stop()
         _timer = New DispatcherTimer()
         ' VB's "/" is floating division, so this is 0.5 seconds.
         _timer.Interval = TimeSpan.FromSeconds(1 / 2)
         AddHandler _timer.Tick, AddressOf UpdateState
 
         ' 订阅播放器状态的变更
+        ' Once only: a page that loads again drops its old subscription first.
+        RemoveHandler BackgroundAudioPlayer.Instance.PlayStateChanged, AddressOf Instance_PlayStateChanged
         AddHandler BackgroundAudioPlayer.Instance.PlayStateChanged, AddressOf Instance_PlayStateChanged
         If BackgroundAudioPlayer.Instance.PlayerState = PlayState.Playing Then
             positionIndicator.IsIndeterminate = False
@@ -272,6 +276,7 @@ Partial Public Class MainPage
             ' 更新控制信息和播放状态信息
             UpdateButtons(True, False, True, True)
             UpdateState(Nothing, Nothing)
+            _timer.Start()
         End If
         ' The completion handler uses MoreMusic, so it must be set before the first search reply
         ' arrives.
