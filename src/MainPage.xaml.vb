@@ -72,10 +72,8 @@ Partial Public Class MainPage
                 While ResultData.IndexOf("  ") > -1
                     ResultData = ResultData.Replace("  ", " ")
                 End While
-                Dim CheckEndClass As String = "</tr>"
                 Dim SearchIndex, EndIndex As Integer
                 Dim SearchItemIndex As Integer = ResultData.IndexOf(CheckStartClass)
-                Dim Temp As Integer = -1
                 Dim MusicHref, MusicName, MusicAuthor, MusicAlbum As String
                 Dim MusicNameClassCheckStr As String = "<td class='second'>".Replace("'", Chr(34))
                 Dim MusicAuthorClassCheckStr As String = "<td class='third'>".Replace("'", Chr(34))
@@ -87,7 +85,6 @@ Partial Public Class MainPage
                 If ResultType = 0 Then
                     ResultS.Items.Clear()
                     NowPage = 0
-                Else
                 End If
                 While SearchItemIndex > -1
                     If ResultFound = False Then
@@ -183,8 +180,7 @@ Partial Public Class MainPage
             Try
                 Dim ResultData As String = e.Result
                 Dim SongHex As String = ""
-                Dim SeachText As String = "var mU"
-                Dim SearchIndex As Integer = ResultData.IndexOf(SeachText)
+                Dim SearchIndex As Integer = ResultData.IndexOf("var mU")
                 Dim SearchStr As String = ""
                 Dim EndIndex As Integer
                 ' Each value is the text between the first two double quotes after its marker. The
@@ -192,7 +188,6 @@ Partial Public Class MainPage
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 SongHex = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
-                SongHex = SongHex
                 SearchIndex = ResultData.IndexOf("sT ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
