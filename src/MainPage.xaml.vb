@@ -77,8 +77,7 @@ Partial Public Class MainPage
                 Dim MusicHref, MusicName, MusicAuthor, MusicAlbum As String
                 Dim MusicNameClassCheckStr As String = "<td class='second'>".Replace("'", Chr(34))
                 Dim MusicAuthorClassCheckStr As String = "<td class='third'>".Replace("'", Chr(34))
-                Dim MusicAlbumClassCheckStr As String = "<td class='fifth'>".Replace("'", Chr(34))
-                Dim MusicHrefClassCheckStr As String = "<td class='fourth'>".Replace("'", Chr(34))
+                Dim MusicAlbumClassCheckStr As String = "<td class='fourth'>".Replace("'", Chr(34))
                 MusicHref = ""
                 ' A new search clears the list, which also takes the More button out, and resets
                 ' the page count. A further page appends instead.
@@ -128,7 +127,7 @@ Partial Public Class MainPage
                         MusicAuthor = "未知"
                     End If
                     ' The album is taken from the cell marked "fourth".
-                    SearchIndex = ResultData.IndexOf(MusicHrefClassCheckStr, EndIndex)
+                    SearchIndex = ResultData.IndexOf(MusicAlbumClassCheckStr, EndIndex)
                     If SearchIndex > -1 Then
                         SearchIndex = ResultData.IndexOf(">", SearchIndex + 1)
                         EndIndex = ResultData.IndexOf("</a>", SearchIndex)
@@ -181,7 +180,7 @@ Partial Public Class MainPage
                 Dim ResultData As String = e.Result
                 Dim SongHex As String = ""
                 Dim SearchIndex As Integer = ResultData.IndexOf("var mU")
-                Dim SearchStr As String = ""
+                Dim SongKey As String = ""
                 Dim EndIndex As Integer
                 ' Each value is the text between the first two double quotes after its marker. The
                 ' markers are searched in sequence from the previous end: mU, sT, Tit, an.
@@ -191,24 +190,24 @@ Partial Public Class MainPage
                 SearchIndex = ResultData.IndexOf("sT ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
-                SearchStr = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
-                Dim HexStr As String = ""
+                SongKey = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
+                Dim SongTitle As String = ""
                 SearchIndex = ResultData.IndexOf("Tit ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
-                HexStr = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
-                Dim ARTStr As String = ""
+                SongTitle = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
+                Dim SongArtist As String = ""
                 SearchIndex = ResultData.IndexOf("an ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
-                ARTStr = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
+                SongArtist = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
                 ' The sT value must parse as a Long; if it doesn't, the error message is shown.
-                SongHex = KillBaidu.DecryptUrl(SongHex, Long.Parse(SearchStr))
-                Dim mTItem As SearchItem
+                SongHex = KillBaidu.DecryptUrl(SongHex, Long.Parse(SongKey))
+                Dim SelectedSong As SearchItem
                 ' The title and artist come from whatever row is selected when the reply arrives,
                 ' not from the row that was tapped.
-                mTItem = CType(ResultS.SelectedItem, SearchItem)
-                Dim track As New AudioTrack(New Uri(SongHex), mTItem.MusicName, mTItem.MusicAuthor, mTItem.MusicVersion, Nothing, Nothing, EnabledPlayerControls.All)
+                SelectedSong = CType(ResultS.SelectedItem, SearchItem)
+                Dim track As New AudioTrack(New Uri(SongHex), SelectedSong.MusicName, SelectedSong.MusicAuthor, SelectedSong.MusicVersion, Nothing, Nothing, EnabledPlayerControls.All)
                 ' Setting Track hands the song to the background player. The UI follows through
                 ' PlayStateChanged.
                 BackgroundAudioPlayer.Instance.Track = track
