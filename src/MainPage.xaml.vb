@@ -256,8 +256,7 @@ Partial Public Class MainPage
         ' A page that loads again stops its old timer first.
         If _timer IsNot Nothing Then _timer.Stop()
         _timer = New DispatcherTimer()
-        ' VB's "/" is floating division, so this is 0.5 seconds.
-        _timer.Interval = TimeSpan.FromSeconds(1 / 2)
+        _timer.Interval = TimeSpan.FromSeconds(0.5)
         AddHandler _timer.Tick, AddressOf UpdateState
 
         ' 订阅播放器状态的变更
@@ -290,7 +289,7 @@ Partial Public Class MainPage
             Case PlayState.Paused
                 UpdateButtons(True, True, False, True)
                 UpdateState(Nothing, Nothing)
-                _timer.[Stop]()
+                _timer.Stop()
         End Select
     End Sub
 
@@ -319,10 +318,10 @@ Partial Public Class MainPage
             Me.positionIndicator.Value = BackgroundAudioPlayer.Instance.Position.TotalSeconds
 
             ' 获取并显示播放点和剩余时间信息
-            Dim position As TimeSpan = BackgroundAudioPlayer.[Instance].Position
+            Dim position As TimeSpan = BackgroundAudioPlayer.Instance.Position
             textPosition.Text = String.Format("{0:d2}:{1:d2}:{2:d2}", position.Hours, position.Minutes, position.Seconds)
             ' For example, a 3:30 track at 1:05 shows -00:02:25.
-            Dim remains As TimeSpan = BackgroundAudioPlayer.[Instance].Track.Duration - position
+            Dim remains As TimeSpan = BackgroundAudioPlayer.Instance.Track.Duration - position
             textRemaining.Text = String.Format("-{0:d2}:{1:d2}:{2:d2}", remains.Hours, remains.Minutes, remains.Seconds)
         End If
     End Sub
@@ -337,7 +336,7 @@ Partial Public Class MainPage
         BackgroundAudioPlayer.Instance.Pause()
     End Sub
 
-    Private Sub previous_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles [previous].Click
+    Private Sub previous_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles previous.Click
         ' 播放上一曲
         Me.positionIndicator.IsIndeterminate = True
         ' The button stays off until the next Playing or Paused state turns it back on.
