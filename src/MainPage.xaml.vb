@@ -191,11 +191,11 @@ Partial Public Class MainPage
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 SongKey = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
-                Dim SongTitle As String = ""
+                Dim SongTitleHex As String = ""
                 SearchIndex = ResultData.IndexOf("Tit ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
                 EndIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
-                SongTitle = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
+                SongTitleHex = ResultData.Substring(SearchIndex + 1, EndIndex - SearchIndex - 1)
                 Dim SongArtist As String = ""
                 SearchIndex = ResultData.IndexOf("an ", EndIndex)
                 SearchIndex = ResultData.IndexOf(""""c, SearchIndex + 1)
